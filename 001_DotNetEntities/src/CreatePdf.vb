@@ -265,7 +265,7 @@ Public Class CreatePdf
                     Process.Start(psi)
                 End If
                 If data.SendMail = True Then
-                    Dim obj As New TelvoLio.SendEmail
+                    Dim obj As New TelvoLio.EmailSender
                     obj.vb6SendEmail(data.MailAddressFrom, data.MailAddressAlias, data.MailAddressTo, data.MailSendCopyToSender, data.MailSubject, data.MailBodyMessage, data.MailAttachmentFile, data.MailServer, data.MailUserName, data.MailUserPassword, data.MailIsSSL, data.MailIsBodyHtml, data.MailServerPort, data.MailReplayAddress)
                 End If
                 ' The only path that sets Ans to True. Every other path sets IsFinshed to True
