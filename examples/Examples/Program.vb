@@ -1,0 +1,14 @@
+''' <summary>
+''' One example for each library, picked by the first argument. The examples use the stand-ins
+''' that stubs/start starts.
+''' </summary>
+Module Program
+    Sub Main(ByVal args As String())
+        Select Case If(args.Length > 0, args(0), "")
+            Case "TelvoLio"
+                TelvoLioExample.Run()
+            Case Else
+                Console.WriteLine("Usage: Examples.exe TelvoLio")
+        End Select
+    End Sub
+End Module
