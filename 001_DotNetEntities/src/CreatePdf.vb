@@ -258,7 +258,7 @@ Public Class CreatePdf
                     psi.WindowStyle = ProcessWindowStyle.Minimized
                     ' Each of the five parameters is escaped and wrapped in quotes, so values
                     ' with spaces or quotes reach the signing program as single arguments.
-                    psi.Arguments = """" + EscapeArgument(data.parmOne) + """ """ + EscapeArgument(data.parmTwo) + """ """ + EscapeArgument(data.parmThree) + """ """ + EscapeArgument(data.parmFour) + """ """ + EscapeArgument(data.parmFive) + """ """
+                    psi.Arguments = """" + EscapeArgument(data.parmOne) + """ """ + EscapeArgument(data.parmTwo) + """ """ + EscapeArgument(data.parmThree) + """ """ + EscapeArgument(data.parmFour) + """ """ + EscapeArgument(data.parmFive) + """"
                     ' Process.Start returns without waiting for the signing program to exit.
                     ' The mail below and the finished flags therefore do not wait for signing
                     ' to end.

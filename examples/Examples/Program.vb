@@ -7,8 +7,10 @@ Module Program
         Select Case If(args.Length > 0, args(0), "")
             Case "TelvoLio"
                 TelvoLioExample.Run()
+            Case "DotNetEntities"
+                DotNetEntitiesExample.Run(args.Length > 1 AndAlso args(1) = "sign")
             Case Else
-                Console.WriteLine("Usage: Examples.exe TelvoLio")
+                Console.WriteLine("Usage: Examples.exe TelvoLio | DotNetEntities [sign]")
         End Select
     End Sub
 End Module
