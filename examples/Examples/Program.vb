@@ -9,8 +9,12 @@ Module Program
                 TelvoLioExample.Run()
             Case "DotNetEntities"
                 DotNetEntitiesExample.Run(args.Length > 1 AndAlso args(1) = "sign")
+            Case "GetDataByWs"
+                GetDataByWsExample.Run()
+            Case "CheckWsgas"
+                CheckWsgasExample.Run()
             Case Else
-                Console.WriteLine("Usage: Examples.exe TelvoLio | DotNetEntities [sign]")
+                Console.WriteLine("Usage: Examples.exe TelvoLio | DotNetEntities [sign] | GetDataByWs | CheckWsgas")
         End Select
     End Sub
 End Module

@@ -53,6 +53,7 @@ Module Service
                 writer.WriteStartElement("soap", "Fault", Soap)
                 writer.WriteElementString("faultcode", "soap:Server")
                 writer.WriteElementString("faultstring", stFault)
+                writer.WriteElementString("detail", "")
                 writer.WriteEndElement()
             Else
                 writer.WriteStartElement(operation.LocalName & "Response", Tempuri)
