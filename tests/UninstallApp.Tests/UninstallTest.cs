@@ -22,9 +22,15 @@ public class UninstallTest
             program.WaitForExit();
             Assert.Equal(0, program.ExitCode);
         }
-        // The program does not wait for msiexec, so the log may still be written to.
-        System.Threading.Thread.Sleep(1000);
+        // The program does not wait for msiexec: both run at once, in either order.
+        string[] lines = File.ReadAllLines(log);
+        for (int i = 0; i < 100 && lines.Length < 2; i++)
+        {
+            System.Threading.Thread.Sleep(100);
+            lines = File.ReadAllLines(log);
+        }
+        Array.Sort(lines, StringComparer.Ordinal);
 
-        Assert.Equal(new[] { "msiexec\t/i\t/tmp/my setup/a.msi", "msiexec\t/i\t/tmp/b.msi" }, File.ReadAllLines(log));
+        Assert.Equal(new[] { "msiexec\t/i\t/tmp/b.msi", "msiexec\t/i\t/tmp/my setup/a.msi" }, lines);
     }
 }
