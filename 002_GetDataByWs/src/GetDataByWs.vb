@@ -148,10 +148,14 @@ Public Class GetDataByWs
         obj.Shana = LShana
         obj.Format = LFormat
         obj.Tavla_Sade = LTavla_sade
+        obj.gas = gas
+        obj.UserName = UserName
+        obj.ToCheckSagur = ToCheckSagur
+        obj.ToCheckHarshot = ToCheckHarshot
         SqlCmd = ""
         ct.Start()
         While SqlCmd = "" And i < 100
-            If ct.Join(10) Then
+            If ct.Join(gas.Timeout) Then
                 SqlCmd = obj.SqlCmd
             End If
             i = i + 1
@@ -231,16 +235,18 @@ Public Class GetDataByWs
             End If
             Return stWhereString
         Catch ex As Exception
-            Return " 1=1"
+            Return " 1=0"
         End Try
     End Function
-    Public Function SaveTextToFile(ByVal strData As String, ByVal FullPath As String, Optional ByVal ErrInfo As String = "") As Boolean
+    Public Function SaveTextToFile(ByVal strData As String, ByVal FullPath As String, Optional ByRef ErrInfo As String = "") As Boolean
         Dim bAns As Boolean = False
         Dim objReader As System.IO.StreamWriter
         Try
             objReader = New System.IO.StreamWriter(FullPath, True)
-            objReader.WriteLine(strData)
-            objReader.Close()
+            Using objReader
+                objReader.WriteLine(strData)
+                objReader.Close()
+            End Using
             bAns = True
         Catch Ex As Exception
             ErrInfo = Ex.Message

@@ -62,6 +62,9 @@ Public Class GetDataByWsTest
         Assert.Equal({"a1"}, Keys(m_Data.SqlCmd))
         Assert.EndsWith(" AND  1=1", Lookup("3", "T_PLAIN", "ept09.kod"))
         Assert.Equal({"a1", "c1"}, Keys(m_Data.SqlCmd))
+        ' Ranges that can't be read let no row through.
+        m_Data.SetUrl("http://127.0.0.1:1/service.asmx")
+        Assert.Equal(" 1=0", m_Data.CheckHarshot("1", "1", "ept09", "kod", ""))
     End Sub
 
     <Fact>
@@ -86,9 +89,10 @@ Public Class GetDataByWsTest
     End Sub
 
     <Fact>
-    Public Sub ThreadVariantGivesTheSameSql()
+    Public Sub ThreadVariantGivesTheSameSqlWithThisInstancesUserAndChecks()
+        m_Data.ToCheckHarshot = True
         m_Data.BuildIturitSqlTheard("1", "1", Year, "T_PLAIN", "ept09.kod")
-        Assert.Equal("SELECT kod, teur , ' ' eteur FROM ept09 WHERE 1=1 AND  teur <> 'Y'", m_Data.SqlCmd)
+        Assert.Equal("SELECT kod, teur , ' ' eteur FROM ept09 WHERE 1=1 AND  teur <> 'Y' AND  (kod  BETWEEN '' AND 'b' OR kod IS NULL OR kod  BETWEEN 'x' AND 'z') ", m_Data.SqlCmd)
     End Sub
 
     <Fact>
