@@ -64,11 +64,11 @@ Public Class EmailSender
     End Function
     Public Function SendEmailWCredentialsNew(ByVal stFrom As String, ByVal stAliasFrom As String, ByVal stTo As String, ByVal SendCopy As Boolean, ByVal stSubject As String, ByVal stBody As String, ByVal stAttach As String, ByVal stServer As String, ByVal StEmailUser As String, ByVal StEmailPwd As String, ByVal BoolEnableSSl As Boolean, ByVal IsBodyHtml As Boolean, ByVal iServerPort As Int32, ByVal stReplayTo As String) As Boolean
         Dim fi As Integer
+        Dim objEmail As System.Net.Mail.MailMessage = Nothing
         Try
             Dim stAttachAddresses(), stToAddresses() As String
             Dim objSmtp As System.Net.Mail.SmtpClient
             Dim iCnout As Integer
-            Dim objEmail As System.Net.Mail.MailMessage
 
             Dim ObjSenderAddress As System.Net.Mail.MailAddress
             Dim objReceiverAddress As System.Net.Mail.MailAddress
@@ -145,6 +145,7 @@ Public Class EmailSender
         Catch ex As Exception
             SendEmailWCredentialsNew = False
             ErrDesc = ex.Message
+            If objEmail IsNot Nothing Then objEmail.Dispose()
         End Try
     End Function
 
@@ -191,6 +192,7 @@ Public Class EmailSender
 
     Public Function SendEmailWithLogo(ByVal stFrom As String, ByVal stAliasFrom As String, ByVal stTo As String, ByVal SendCopy As Boolean, ByVal stSubject As String, ByVal stBody As String, ByVal stAttach As String, ByVal stServer As String, ByVal StEmailUser As String, ByVal StEmailPwd As String, ByVal BoolEnableSSl As Boolean, ByVal IsBodyHtml As Boolean, ByVal stLogoFile As String, ByVal iServerPort As Int32, ByVal stReplayTo As String) As Boolean
         Dim fi As Integer
+        Dim objEmail As System.Net.Mail.MailMessage = Nothing
         Try
 
             Dim stAttachAddresses(), stToAddresses() As String
@@ -201,7 +203,6 @@ Public Class EmailSender
             Dim objReceiverAddress As System.Net.Mail.MailAddress
             Dim iCnout As Integer
             Dim iTagStarPos, iTagEndPos As Integer
-            Dim objEmail As System.Net.Mail.MailMessage
             Dim ObjcredentialNew As Net.NetworkCredential
             Dim stTagName As String
 
@@ -299,6 +300,7 @@ Public Class EmailSender
             SendEmailWithLogo = False
             ' Unlike the non-logo path, the stack trace is appended to the error text.
             ErrDesc = ex.Message & ex.StackTrace
+            If objEmail IsNot Nothing Then objEmail.Dispose()
         End Try
     End Function
 
