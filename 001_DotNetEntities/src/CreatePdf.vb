@@ -117,6 +117,8 @@ Public Class CreatePdf
 
         End If
 
+        m_IsFinshed = False
+        m_ans = False
         oThread.Start(Param)
 
     End Sub
@@ -152,6 +154,8 @@ Public Class CreatePdf
 
         End If
 
+        m_IsFinshed = False
+        m_ans = False
         oThread.Start(Param)
 
     End Sub
@@ -169,6 +173,8 @@ Public Class CreatePdf
         Param.SignPdf = False
         Param.SignWithPdfCreator = False
         Param.SendMail = False
+        m_IsFinshed = False
+        m_ans = False
         oThread.Start(Param)
 
     End Sub
@@ -209,6 +215,7 @@ Public Class CreatePdf
             '3. You have to wait for serving the job into the queue
             If Not pdfCreatorJobQueue.WaitForJob(Param.SecondsToWait) Then
                 pdfCreatorJobQueue.ReleaseCom()
+                m_SendToPrinter = False
                 m_IsFinshed = True
                 m_ans = False
                 ' data is declared as Object, so data.SecondsToWait is bound at run time. It
@@ -259,14 +266,27 @@ Public Class CreatePdf
                     ' Each of the five parameters is escaped and wrapped in quotes, so values
                     ' with spaces or quotes reach the signing program as single arguments.
                     psi.Arguments = """" + EscapeArgument(data.parmOne) + """ """ + EscapeArgument(data.parmTwo) + """ """ + EscapeArgument(data.parmThree) + """ """ + EscapeArgument(data.parmFour) + """ """ + EscapeArgument(data.parmFive) + """"
-                    ' Process.Start returns without waiting for the signing program to exit.
-                    ' The mail below and the finished flags therefore do not wait for signing
-                    ' to end.
-                    Process.Start(psi)
+                    ' The mail below and the finished flags wait for the signing program to
+                    ' exit, and an exit code other than 0 fails the run.
+                    Dim signProcess As Process = Process.Start(psi)
+                    signProcess.WaitForExit()
+                    If signProcess.ExitCode <> 0 Then
+                        m_IsFinshed = True
+                        m_ans = False
+                        ErrorString = "The signing program ended with exit code " & signProcess.ExitCode
+                        WriteToFile(Param.LogFile, ErrorString)
+                        Exit Sub
+                    End If
                 End If
                 If data.SendMail = True Then
                     Dim obj As New TelvoLio.EmailSender
-                    obj.vb6SendEmail(data.MailAddressFrom, data.MailAddressAlias, data.MailAddressTo, data.MailSendCopyToSender, data.MailSubject, data.MailBodyMessage, data.MailAttachmentFile, data.MailServer, data.MailUserName, data.MailUserPassword, data.MailIsSSL, data.MailIsBodyHtml, data.MailServerPort, data.MailReplayAddress)
+                    If Not obj.vb6SendEmail(data.MailAddressFrom, data.MailAddressAlias, data.MailAddressTo, data.MailSendCopyToSender, data.MailSubject, data.MailBodyMessage, data.MailAttachmentFile, data.MailServer, data.MailUserName, data.MailUserPassword, data.MailIsSSL, data.MailIsBodyHtml, data.MailServerPort, data.MailReplayAddress) Then
+                        m_IsFinshed = True
+                        m_ans = False
+                        ErrorString = obj.ErrDesc
+                        WriteToFile(Param.LogFile, ErrorString)
+                        Exit Sub
+                    End If
                 End If
                 ' The only path that sets Ans to True. Every other path sets IsFinshed to True
                 ' and Ans to False.
@@ -275,7 +295,9 @@ Public Class CreatePdf
             End If
         Catch ex As Exception
             If bCoInitialized Then pdfCreatorJobQueue.ReleaseCom()
-            ' On an exception, ErrorString is not set; the details go only to the log file.
+            ' On an exception, ErrorString holds its message; the details go to the log file.
+            ErrorString = ex.Message
+            m_SendToPrinter = False
             m_IsFinshed = True
             m_ans = False
             WriteToFile(Param.LogFile, ex)

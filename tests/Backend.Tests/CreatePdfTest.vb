@@ -56,24 +56,39 @@ Public Class CreatePdfTest
         Dim stRaw As String = Received(stTo)
         Assert.Contains("filename=""out file.pdf""", stRaw)
         Assert.Contains(Convert.ToBase64String(Text.Encoding.ASCII.GetBytes("document to sign")), stRaw)
+
+        ' A mail that can't be sent fails the run. Under Mono the mailed PDF stays open (README).
+        pdf.CreateSignPdfFile(220, m_Pdf & "2", False, 10, m_Log, "/certs/signer.pfx", "pfx password", True, Server, User, "wrong", Port.ToString(), False,
+            "from@example.com", "Signer", NewAddress(), "", False, False, "Signed PDF", "Attached.", m_Pdf & "2")
+        Print(pdf, "document to sign")
+        Assert.False(pdf.Ans)
+        Assert.NotEqual("", pdf.ErrorString)
     End Sub
 
     <Fact>
-    Public Sub CreatePdfFileAndSignItStartsTheSigningProgramWithFiveArguments()
+    Public Sub CreatePdfFileAndSignItStartsTheSigningProgramWithFiveArgumentsAndMailsTheSignedPdf()
         Dim stArgs As String = IO.Path.Combine(m_Folder, "args.txt")
         Dim stProgram As String = IO.Path.Combine(m_Folder, "sign.sh")
-        IO.File.WriteAllText(stProgram, "#!/bin/sh" & vbLf & "printf '%s\n' ""$@"" > """ & stArgs & ".tmp""; mv """ & stArgs & ".tmp"" """ & stArgs & """" & vbLf)
+        IO.File.WriteAllText(stProgram, "#!/bin/sh" & vbLf & "sleep 1; printf '%s\n' ""$@"" > """ & stArgs & """; printf ' signed' >> ""$1""" & vbLf)
         Process.Start("chmod", "+x """ & stProgram & """").WaitForExit()
         Dim stTricky As String = "C:\my ""signed"" files\"
+        Dim stTo As String = NewAddress()
         Dim pdf As New CreatePdf
         pdf.CreatePdfFileAndSignIt(220, m_Pdf, False, 10, m_Log, stProgram, m_Pdf, stTricky, "", "four", Nothing,
-            False, "", "", "", "", False, "", "", "", "", False, False, "", "", "")
+            True, Server, User, Password, Port.ToString(), False, "from@example.com", "", stTo, "", False, False, "Signed PDF", "Attached.", m_Pdf)
         Print(pdf, "document")
 
         Assert.True(pdf.Ans)
         Assert.Contains("PdfSettings.Signature.Enabled=false", Settings())
-        WaitFor(Function() IO.File.Exists(stArgs))
         Assert.Equal({m_Pdf, stTricky, "", "four", ""}, IO.File.ReadAllLines(stArgs))
+        Assert.Contains(Convert.ToBase64String(Text.Encoding.ASCII.GetBytes("document signed")), Received(stTo))
+
+        ' A signing program that fails fails the run. Under Mono the mailed PDF stays open (README).
+        pdf.CreatePdfFileAndSignIt(220, m_Pdf & "2", False, 10, m_Log, "/bin/false", "", "", "", "", "",
+            False, "", "", "", "", False, "", "", "", "", False, False, "", "", "")
+        Print(pdf, "document")
+        Assert.False(pdf.Ans)
+        Assert.Equal({pdf.ErrorString}, IO.File.ReadAllLines(m_Log))
     End Sub
 
     <Fact>
@@ -86,6 +101,12 @@ Public Class CreatePdfTest
         Assert.StartsWith("The print job did not reach the queue within", pdf.ErrorString)
         Assert.Equal({pdf.ErrorString}, IO.File.ReadAllLines(m_Log))
         Assert.False(IO.File.Exists(m_Pdf))
+
+        ' A second run on the same instance is not finished until its own job ends.
+        pdf.CreatePdfFile(220, m_Pdf, False, 10, m_Log)
+        Assert.False(pdf.IsFinshed)
+        Print(pdf, "document")
+        Assert.True(pdf.Ans)
     End Sub
 
     <Fact>
