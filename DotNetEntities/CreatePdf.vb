@@ -183,7 +183,7 @@ Public Class CreatePdf
     ''' signed and whether it is mailed.
     ''' </summary>
     Private Sub ThreadTask(ByVal data As Object)
-        Dim bCoInitialized As Boolean = False
+        Dim bQueueCreated As Boolean = False
         Dim Param As MyParameters = CType(data, MyParameters)
         Dim pdfCreatorJobQueue As Object = Nothing
         Dim pdfCreatorJob As Object
@@ -197,7 +197,7 @@ Public Class CreatePdf
             End If
             ' Set only after CreateObject has succeeded, so the Catch block calls ReleaseCom
             ' only when a queue object exists.
-            bCoInitialized = True
+            bQueueCreated = True
             m_IsFinshed = False
             m_ans = False
 
@@ -207,39 +207,37 @@ Public Class CreatePdf
             ' folder.
             If String.IsNullOrEmpty(Param.LogFile) Then Param.LogFile = AddSlashToEndOfPath(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetEntryAssembly.Location)) & "CreatePdfLog.txt"
 
-            '2. Initialize the Queue (just default)
+            'Initialize the Queue (just default)
             pdfCreatorJobQueue.Initialize()
             ' SendToPrinter is True only while WaitForJob is waiting, so a caller polling it
             ' can tell when the queue is ready for a print job.
             m_SendToPrinter = True
-            '3. You have to wait for serving the job into the queue
+            'You have to wait for serving the job into the queue
             If Not pdfCreatorJobQueue.WaitForJob(Param.SecondsToWait) Then
                 pdfCreatorJobQueue.ReleaseCom()
                 m_SendToPrinter = False
                 m_IsFinshed = True
                 m_ans = False
-                ' data is declared as Object, so data.SecondsToWait is bound at run time. It
-                ' is the same object as Param.
-                ErrorString = "The print job did not reach the queue within" & data.SecondsToWait.ToString & " seconds"
+                ErrorString = "The print job did not reach the queue within" & Param.SecondsToWait.ToString & " seconds"
                 WriteToFile(Param.LogFile, ErrorString)
                 Exit Sub
             End If
             m_SendToPrinter = False
 
-            '4. Selecting the new PDF
+            'Selecting the new PDF
             pdfCreatorJob = pdfCreatorJobQueue.NextJob()
             pdfCreatorJob.SetProfileSetting("OutputFormat", "Pdf") ' avoid the Select PDF file format window on 1.3+ 
-            If data.ShowFile = True Then
+            If Param.ShowFile = True Then
                 pdfCreatorJob.SetProfileSetting("OpenViewer", "true") ' Open the viewer
             Else
                 pdfCreatorJob.SetProfileSetting("OpenViewer", "false")
             End If
             ' PDFCreator signs the file itself only when both flags are set. In every other
             ' case signing is switched off in the profile.
-            If data.SignPdf = True And data.SignWithPdfCreator = True Then
+            If Param.SignPdf = True And Param.SignWithPdfCreator = True Then
                 pdfCreatorJob.SetProfileSetting("PdfSettings.Signature.Enabled", "true")
-                pdfCreatorJob.SetProfileSetting("PdfSettings.Signature.CertificateFile", data.CertificateFile)
-                pdfCreatorJob.SetProfileSetting("PdfSettings.Signature.SignaturePassword", data.SignaturePassword)
+                pdfCreatorJob.SetProfileSetting("PdfSettings.Signature.CertificateFile", Param.CertificateFile)
+                pdfCreatorJob.SetProfileSetting("PdfSettings.Signature.SignaturePassword", Param.SignaturePassword)
                 pdfCreatorJob.SetProfileSetting("PdfSettings.Signature.DisplaySignatureInDocument", "true")
             Else
                 pdfCreatorJob.SetProfileSetting("PdfSettings.Signature.Enabled", "false")
@@ -260,12 +258,12 @@ Public Class CreatePdf
             Else
                 pdfCreatorJobQueue.ReleaseCom()
 
-                If data.SignPdf = True And data.SignWithPdfCreator = False Then
-                    Dim psi As New System.Diagnostics.ProcessStartInfo(data.SignProgram)
+                If Param.SignPdf = True And Param.SignWithPdfCreator = False Then
+                    Dim psi As New System.Diagnostics.ProcessStartInfo(Param.SignProgram)
                     psi.WindowStyle = ProcessWindowStyle.Minimized
                     ' Each of the five parameters is escaped and wrapped in quotes, so values
                     ' with spaces or quotes reach the signing program as single arguments.
-                    psi.Arguments = """" + EscapeArgument(data.parmOne) + """ """ + EscapeArgument(data.parmTwo) + """ """ + EscapeArgument(data.parmThree) + """ """ + EscapeArgument(data.parmFour) + """ """ + EscapeArgument(data.parmFive) + """"
+                    psi.Arguments = """" + EscapeArgument(Param.parmOne) + """ """ + EscapeArgument(Param.parmTwo) + """ """ + EscapeArgument(Param.parmThree) + """ """ + EscapeArgument(Param.parmFour) + """ """ + EscapeArgument(Param.parmFive) + """"
                     ' The mail below and the finished flags wait for the signing program to
                     ' exit, and an exit code other than 0 fails the run.
                     Dim signProcess As Process = Process.Start(psi)
@@ -278,9 +276,9 @@ Public Class CreatePdf
                         Exit Sub
                     End If
                 End If
-                If data.SendMail = True Then
+                If Param.SendMail = True Then
                     Dim obj As New TelvoLio.EmailSender
-                    If Not obj.vb6SendEmail(data.MailAddressFrom, data.MailAddressAlias, data.MailAddressTo, data.MailSendCopyToSender, data.MailSubject, data.MailBodyMessage, data.MailAttachmentFile, data.MailServer, data.MailUserName, data.MailUserPassword, data.MailIsSSL, data.MailIsBodyHtml, data.MailServerPort, data.MailReplayAddress) Then
+                    If Not obj.vb6SendEmail(Param.MailAddressFrom, Param.MailAddressAlias, Param.MailAddressTo, Param.MailSendCopyToSender, Param.MailSubject, Param.MailBodyMessage, Param.MailAttachmentFile, Param.MailServer, Param.MailUserName, Param.MailUserPassword, Param.MailIsSSL, Param.MailIsBodyHtml, Param.MailServerPort, Param.MailReplayAddress) Then
                         m_IsFinshed = True
                         m_ans = False
                         ErrorString = obj.ErrDesc
@@ -294,7 +292,7 @@ Public Class CreatePdf
                 m_ans = True
             End If
         Catch ex As Exception
-            If bCoInitialized Then pdfCreatorJobQueue.ReleaseCom()
+            If bQueueCreated Then pdfCreatorJobQueue.ReleaseCom()
             ' On an exception, ErrorString holds its message; the details go to the log file.
             ErrorString = ex.Message
             m_SendToPrinter = False
