@@ -187,7 +187,7 @@ Public Class GetDataByWs
     Private Function Reverse(ByVal str As String) As String
         Dim charArray As Char() = str.ToCharArray()
         Array.Reverse(charArray)
-        Return New [String](charArray)
+        Return New String(charArray)
     End Function
 
     Public Function CheckHarshot(ByVal stConc As String, ByVal stHevra As String, ByVal stTableName As String, ByVal stKey As String, ByVal stValue As String) As String
@@ -240,12 +240,12 @@ Public Class GetDataByWs
     End Function
     Public Function SaveTextToFile(ByVal strData As String, ByVal FullPath As String, Optional ByRef ErrInfo As String = "") As Boolean
         Dim bAns As Boolean = False
-        Dim objReader As System.IO.StreamWriter
+        Dim objWriter As System.IO.StreamWriter
         Try
-            objReader = New System.IO.StreamWriter(FullPath, True)
-            Using objReader
-                objReader.WriteLine(strData)
-                objReader.Close()
+            objWriter = New System.IO.StreamWriter(FullPath, True)
+            Using objWriter
+                objWriter.WriteLine(strData)
+                objWriter.Close()
             End Using
             bAns = True
         Catch Ex As Exception
@@ -257,7 +257,6 @@ Public Class GetDataByWs
         Dim myDt As New DataTable
         Dim stSql As String, stRes As String
         Try
-            myDt = New DataTable
             stSql = "select " & stFunctionToRun & " from dual"
             myDt = gas.GetTableFromAnySql(stSql)
             stRes = GetValueFromDataTable(myDt, 0, 0)
@@ -341,7 +340,7 @@ Public Class GetDataByWs
     Private Function GetIturitSql(ByVal stFormat As String, ByVal stTavlaSade As String, ByVal stSade As String, ByVal stWhereStr As String) As String
 
         Dim myDt As New DataTable, stSql As String, stKodOrSug As String
-        Dim stWhereStrConc As String, stWhereStrHevra As String, tSeqOl As ColumnsExistsRec
+        Dim stWhereStrConc As String, stWhereStrHevra As String, tColumns As ColumnsExistsRec
 
         stSql = "SELECT a.tavla_iturit,a.sug_iturit,a.where_str,a.key_1,a.key_2,a.key_3,a.seder "
         stSql &= " FROM ect57 a,ect23 b"
@@ -357,17 +356,17 @@ Public Class GetDataByWs
         If Not myDt.Rows.Count = 0 Then
             stKodOrSug = myDt.Rows(0)("sug_iturit").ToString().Trim()
             If stKodOrSug = "OTHER" Then
-                tSeqOl = CheckIfExistConcAndETeurAtTable(myDt.Rows(0)("tavla_iturit").ToString().Trim())
+                tColumns = CheckIfExistConcAndETeurAtTable(myDt.Rows(0)("tavla_iturit").ToString().Trim())
                 stWhereStrConc = "conc = '" & Conc.Trim() & "'"
                 stWhereStrHevra = " and hevra = '" & Hevra.Trim() & "'"
                 SqlCmd = "SELECT " & myDt.Rows(0)("key_1").ToString().Trim() + ", teur"
-                If tSeqOl.ETeur Then
+                If tColumns.ETeur Then
                     SqlCmd &= " , eteur"
                 Else
                     SqlCmd &= " , ' ' eteur"
                 End If
                 SqlCmd &= " FROM " & myDt.Rows(0)("tavla_iturit").ToString().Trim()
-                If tSeqOl.Conc Then
+                If tColumns.Conc Then
                     SqlCmd &= " WHERE " & stWhereStrConc & stWhereStrHevra
                 Else
                     SqlCmd &= " WHERE 1=1"
@@ -457,21 +456,21 @@ Public Class GetDataByWs
     End Function
     Public Function BuildIturitKodSql(ByVal IturitTable As String) As String
         Dim myDt As New DataTable
-        Dim stTablet As String, stKodTable As String, stTypeAndVal As String, stKodFormat As String, stKodType As String, stKodVal As String
-        Dim stSql As String()
-        stSql = {" SELECT ecz00_e_parm('me','" & Conc.Trim() & "','" & Hevra.Trim() & "','" & Date.Today.Year.ToString() & "','ניהול-קוד-אלטרנטיבי') from dual"}
-        myDt = gas.GetTableFromAnySql(stSql(0))
-        stTablet = GetValueFromDataTable(myDt, 0, 0)
-        If stTablet.CompareTo("כ") = 0 Then
+        Dim stManageAltKod As String, stKodTable As String, stTypeAndVal As String, stKodFormat As String, stKodType As String, stKodVal As String
+        Dim stSql As String
+        stSql = " SELECT ecz00_e_parm('me','" & Conc.Trim() & "','" & Hevra.Trim() & "','" & Date.Today.Year.ToString() & "','ניהול-קוד-אלטרנטיבי') from dual"
+        myDt = gas.GetTableFromAnySql(stSql)
+        stManageAltKod = GetValueFromDataTable(myDt, 0, 0)
+        If stManageAltKod.CompareTo("כ") = 0 Then
             Dim sStrs As String()
-            stSql = {" SELECT ecz00_e_parm('me','" & Conc.Trim() & "','" & Hevra.Trim() & "','" & Date.Today.Year.ToString() & "','טבלה-קוד-אלטרנטיבי') from dual"}
-            myDt = gas.GetTableFromAnySql(stSql(0))
+            stSql = " SELECT ecz00_e_parm('me','" & Conc.Trim() & "','" & Hevra.Trim() & "','" & Date.Today.Year.ToString() & "','טבלה-קוד-אלטרנטיבי') from dual"
+            myDt = gas.GetTableFromAnySql(stSql)
             stKodTable = GetValueFromDataTable(myDt, 0, 0)
             If stKodTable.CompareTo("") = 0 Then 'לא מוגדר
                 Return BuildIturitKodSugSql("KOD", IturitTable)
             Else
-                stSql = {" SELECT teur, eteur  FROM ect11 WHERE conc = '" & Conc.Trim() & "' AND hevra = '" & Hevra.Trim() & "' AND tavla = '" & stKodTable & "' AND kod = '" & IturitTable & "'"}
-                myDt = gas.GetTableFromAnySql(stSql(0))
+                stSql = " SELECT teur, eteur  FROM ect11 WHERE conc = '" & Conc.Trim() & "' AND hevra = '" & Hevra.Trim() & "' AND tavla = '" & stKodTable & "' AND kod = '" & IturitTable & "'"
+                myDt = gas.GetTableFromAnySql(stSql)
                 stKodType = GetValueFromDataTable(myDt, 0, 0)
                 stTypeAndVal = GetValueFromDataTable(myDt, 0, 1)
                 If stKodType.CompareTo("") = 0 Or stTypeAndVal.CompareTo("") = 0 Then
@@ -505,9 +504,9 @@ Public Class GetDataByWs
     End Function
     Private Function CheckIfExistConcAndETeurAtTable(ByVal stTableName As String) As ColumnsExistsRec
         Dim myDt As New DataTable, stSql As String
-        Dim bTemp As ColumnsExistsRec
-        bTemp.Conc = False
-        bTemp.ETeur = False
+        Dim tColumns As ColumnsExistsRec
+        tColumns.Conc = False
+        tColumns.ETeur = False
         Try
             stSql = "SELECT all_tab_columns.column_name"
             stSql &= " FROM all_tab_columns"
@@ -516,23 +515,23 @@ Public Class GetDataByWs
             stSql &= " AND all_tab_columns.column_name in ('CONC','ETEUR')"
             myDt = gas.GetTableFromAnySql(stSql)
             If myDt Is DBNull.Value Then
-                Return bTemp
+                Return tColumns
             End If
             If myDt.Rows.Count = 0 Then
-                Return bTemp
+                Return tColumns
             End If
             For Each dr As DataRow In myDt.Rows
                 If dr.Item(0).ToString().Trim().ToUpper.CompareTo("CONC") = 0 Then
-                    bTemp.Conc = True
+                    tColumns.Conc = True
                 ElseIf dr.Item(0).ToString().Trim().ToUpper.CompareTo("ETEUR") = 0 Then
-                    bTemp.ETeur = True
+                    tColumns.ETeur = True
                 End If
             Next
         Catch ex As Exception
-            bTemp.Conc = True
-            bTemp.ETeur = True
+            tColumns.Conc = True
+            tColumns.ETeur = True
         End Try
-        Return bTemp
+        Return tColumns
     End Function
     Public Function GetAdoFromAnySql(Optional ByVal LSqlCmd As String = "", Optional ByVal AddToWhere As String = "", Optional ByVal GetAllRec As Boolean = False) As ADODB.Recordset
         If LSqlCmd = "" Then
