@@ -68,7 +68,7 @@ Public Class EmailSender
         Try
             Dim stAttachAddresses(), stToAddresses() As String
             Dim objSmtp As System.Net.Mail.SmtpClient
-            Dim iCnout As Integer
+            Dim iAttach As Integer
 
             Dim ObjSenderAddress As System.Net.Mail.MailAddress
             Dim objReceiverAddress As System.Net.Mail.MailAddress
@@ -85,13 +85,13 @@ Public Class EmailSender
             ' MailAddress rejects, and the call returns False.
             stToAddresses = Split(stTo, ",")
             objReceiverAddress = New System.Net.Mail.MailAddress(stToAddresses(0))
-            Dim objReplayToAddresse As System.Net.Mail.MailAddress
+            Dim objReplyToAddress As System.Net.Mail.MailAddress
 
             ' With no reply-to given, replies go to the sender address without its alias.
             If stReplayTo.Trim.CompareTo("") = 0 Then
-                objReplayToAddresse = New System.Net.Mail.MailAddress(stFrom)
+                objReplyToAddress = New System.Net.Mail.MailAddress(stFrom)
             Else
-                objReplayToAddresse = New System.Net.Mail.MailAddress(stReplayTo)
+                objReplyToAddress = New System.Net.Mail.MailAddress(stReplayTo)
             End If
 
 
@@ -105,18 +105,18 @@ Public Class EmailSender
             Next
 
             stAttachAddresses = Split(stAttach, ";")
-            For iCnout = 0 To stAttachAddresses.Length - 1
+            For iAttach = 0 To stAttachAddresses.Length - 1
                 ' Skips entries of zero or one character, such as the empty ones produced by a
                 ' trailing or doubled ";". Each remaining path is opened as a file, and a missing
                 ' file fails the whole send.
-                If stAttachAddresses(iCnout).Length > 1 Then
-                    objEmail.Attachments.Add(New System.Net.Mail.Attachment(stAttachAddresses(iCnout), "application/octet-stream"))
+                If stAttachAddresses(iAttach).Length > 1 Then
+                    objEmail.Attachments.Add(New System.Net.Mail.Attachment(stAttachAddresses(iAttach), "application/octet-stream"))
                 End If
             Next
             ' Only the subject encoding is set here; the body keeps the MailMessage default.
             objEmail.SubjectEncoding = System.Text.Encoding.GetEncoding("Windows-1255")
             objEmail.IsBodyHtml = IsBodyHtml
-            objEmail.ReplyTo = objReplayToAddresse
+            objEmail.ReplyTo = objReplyToAddress
             objSmtp = New System.Net.Mail.SmtpClient(stServer, iServerPort)
             If SendCopy Then
                 objEmail.Bcc.Add(stFrom)
@@ -196,18 +196,18 @@ Public Class EmailSender
         Try
 
             Dim stAttachAddresses(), stToAddresses() As String
-            Dim HtmlPosEnd As Boolean
+            Dim LogoEmbedded As Boolean
             Dim objSmtp As System.Net.Mail.SmtpClient
 
             Dim ObjSenderAddress As System.Net.Mail.MailAddress
             Dim objReceiverAddress As System.Net.Mail.MailAddress
-            Dim iCnout As Integer
-            Dim iTagStarPos, iTagEndPos As Integer
+            Dim iAttach As Integer
+            Dim iTagStartPos, iTagEndPos As Integer
             Dim ObjcredentialNew As Net.NetworkCredential
             Dim stTagName As String
 
             Dim lLogoResource As System.Net.Mail.LinkedResource
-            Dim objReplayToAddresse As System.Net.Mail.MailAddress
+            Dim objReplyToAddress As System.Net.Mail.MailAddress
             objSmtp = New System.Net.Mail.SmtpClient(stServer, iServerPort)
             If stAliasFrom.Trim.CompareTo("") = 0 Then
                 ObjSenderAddress = New System.Net.Mail.MailAddress(stFrom)
@@ -217,9 +217,9 @@ Public Class EmailSender
             stToAddresses = Split(stTo, ",")
             objReceiverAddress = New System.Net.Mail.MailAddress(stToAddresses(0))
             If stReplayTo.Trim.CompareTo("") = 0 Then
-                objReplayToAddresse = New System.Net.Mail.MailAddress(stFrom)
+                objReplyToAddress = New System.Net.Mail.MailAddress(stFrom)
             Else
-                objReplayToAddresse = New System.Net.Mail.MailAddress(stReplayTo)
+                objReplyToAddress = New System.Net.Mail.MailAddress(stReplayTo)
             End If
 
             objEmail = New System.Net.Mail.MailMessage(ObjSenderAddress, objReceiverAddress)
@@ -237,44 +237,44 @@ Public Class EmailSender
             End If
             ' This reassigns the same subject set above, so it has no effect.
             objEmail.Subject = stSubject
-            objEmail.ReplyTo = objReplayToAddresse
-            HtmlPosEnd = False
+            objEmail.ReplyTo = objReplyToAddress
+            LogoEmbedded = False
             objEmail.SubjectEncoding = System.Text.Encoding.GetEncoding("Windows-1255")
-            iTagStarPos = InStr(stBody, "cid:", vbTextCompare)
+            iTagStartPos = InStr(stBody, "cid:", vbTextCompare)
             ' Only the first "cid:" in the body is used. A match at position 1, or one with no
-            ' double quote after it, leaves HtmlPosEnd False, so no logo is embedded.
-            If iTagStarPos > 1 Then
-                iTagEndPos = InStr(iTagStarPos, stBody, """")
-                If iTagEndPos > iTagStarPos Then
+            ' double quote after it, leaves LogoEmbedded False, so no logo is embedded.
+            If iTagStartPos > 1 Then
+                iTagEndPos = InStr(iTagStartPos, stBody, """")
+                If iTagEndPos > iTagStartPos Then
                     ' Converts the end position into the length of the content id. InStr is
                     ' 1-based and Substring is 0-based. For the body <img src="cid:logo">,
-                    ' iTagStarPos is 11 and the closing quote is at 19, so the length is 19 - 11 -
-                    ' 4 = 4 and Substring(14, 4) gives "logo".
-                    iTagEndPos = iTagEndPos - iTagStarPos - 4
-                    stTagName = stBody.Substring(iTagStarPos + 3, iTagEndPos)
+                    ' iTagStartPos is 11 and the closing quote is at 19, so the length is
+                    ' 19 - 11 - 4 = 4 and Substring(14, 4) gives "logo".
+                    iTagEndPos = iTagEndPos - iTagStartPos - 4
+                    stTagName = stBody.Substring(iTagStartPos + 3, iTagEndPos)
                     ' insert the body of the mail
-                    Dim vImage As System.Net.Mail.AlternateView = System.Net.Mail.AlternateView.CreateAlternateViewFromString(stBody, System.Text.Encoding.GetEncoding(1255), "text/html")
+                    Dim vHtmlView As System.Net.Mail.AlternateView = System.Net.Mail.AlternateView.CreateAlternateViewFromString(stBody, System.Text.Encoding.GetEncoding(1255), "text/html")
                     ' Create a LinkedResource object for each embedded image
                     lLogoResource = New System.Net.Mail.LinkedResource(stLogoFile)
                     ' This must equal the text after "cid:" so the HTML image reference resolves
                     ' to the attached logo file.
                     lLogoResource.ContentId = stTagName
-                    vImage.LinkedResources.Add(lLogoResource)
-                    objEmail.AlternateViews.Add(vImage)
+                    vHtmlView.LinkedResources.Add(lLogoResource)
+                    objEmail.AlternateViews.Add(vHtmlView)
 
-                    HtmlPosEnd = True
+                    LogoEmbedded = True
                 End If
             End If
 
-            ' HtmlPosEnd True means the HTML alternate view carries the body and the IsBodyHtml
+            ' LogoEmbedded True means the HTML alternate view carries the body and the IsBodyHtml
             ' argument is ignored.
-            If HtmlPosEnd = False Then
+            If LogoEmbedded = False Then
                 objEmail.IsBodyHtml = IsBodyHtml
                 objEmail.Body = stBody
             End If
-            For iCnout = 0 To stAttachAddresses.Length - 1
-                If stAttachAddresses(iCnout).Length > 1 Then
-                    objEmail.Attachments.Add(New System.Net.Mail.Attachment(stAttachAddresses(iCnout), "application/octet-stream"))
+            For iAttach = 0 To stAttachAddresses.Length - 1
+                If stAttachAddresses(iAttach).Length > 1 Then
+                    objEmail.Attachments.Add(New System.Net.Mail.Attachment(stAttachAddresses(iAttach), "application/octet-stream"))
                 End If
             Next
 
