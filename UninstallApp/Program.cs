@@ -9,12 +9,12 @@ namespace UninstallApp
             foreach (string arg in args)
             {
 
-                string[] arry = arg.Split('=');
+                string[] parts = arg.Split('=');
                 // Only "/u=<path>" switches act, case-insensitively; a bare "/u" is skipped, and
                 // each matching switch starts its own msiexec.
-                if (arry[0].ToLower() == "/u" && arry.Length > 1)
+                if (parts[0].ToLower() == "/u" && parts.Length > 1)
                 {
-                    string MsiUnInstallPath = @arry[1];
+                    string MsiUnInstallPath = parts[1];
 
                     string system = Environment.GetFolderPath(Environment.SpecialFolder.System);
                     System.Diagnostics.Process proc = new System.Diagnostics.Process();
